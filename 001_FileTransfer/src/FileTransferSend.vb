@@ -50,7 +50,7 @@ Public Class FileTransferSend
                     If readBytes > 0 Then
                         s.Send(m_data, readBytes, SocketFlags.None)
                         m_bytesSent += readBytes
-                        RaiseEvent TransferProgressChanged(Me, m_bytesSent, frmMain.GetFileSize(frmMain.OFD1.FileName))
+                        RaiseEvent TransferProgressChanged(Me, m_bytesSent, fs.Length)
                     End If
                 Loop While readBytes > 0
             Catch

@@ -223,7 +223,7 @@ Public Class frmMain
     Private Sub TransferProgressChangedHandler(ByVal sender As FileTransferSend, ByVal current As Long, ByVal maximum As Long)
         ' DisplayMessage re-posts to the UI thread, so this works whichever thread raises the
         ' event.
-        DisplayMessage("PRG#100")
+        DisplayMessage("PRG#" & current)
     End Sub
 
 End Class
