@@ -65,6 +65,7 @@ Public Class frmMain
             Select Case command
                 Case "MSG#"
                     displayText = message
+                    lstData.Items.Add(displayText)
                 Case "MSGB"
                     MsgBox(message, MsgBoxStyle.Critical, "Message")
                     displayText = message
@@ -86,7 +87,6 @@ Public Class frmMain
 
 
             End Select
-            Me.lstData.Items.Add(displayText)
         End If
     End Sub
 
