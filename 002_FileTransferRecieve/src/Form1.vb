@@ -188,6 +188,7 @@ Public Class Form1
                 writer.Write("CON#")
 
                 connecting = True ' the socket is connected
+                connected = True
 
                 ' give user access to send messages
                 DisableInput(False)
