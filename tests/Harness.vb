@@ -51,6 +51,11 @@ Module Harness
         Assert.True(condition())
     End Sub
 
+    ' True when the other end closes the connection within 20 seconds, with nothing more to read.
+    Function Ends(s As Net.Sockets.Socket) As Boolean
+        Return s.Poll(20000000, Net.Sockets.SelectMode.SelectRead) AndAlso s.Receive(New Byte(0) {}) = 0
+    End Function
+
     Function Lines(list As ListBox) As String()
         Return OnUi(Function() list.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray())
     End Function

@@ -72,6 +72,11 @@ Public Class SenderTests
                     End Function)
             File.Delete(received)
             WaitFor(Function() OnUi(Function() sender.prgStatus.Value = size AndAlso sender.prgStatus.Maximum = size))
+            ' Once the file is sent, the sender closes the transfer, and a reader sees its end.
+            Using client As New Net.Sockets.TcpClient("127.0.0.1", New FileTransferSend(path).GetPortNumber)
+                Assert.Equal(bytes, New BinaryReader(client.GetStream()).ReadBytes(size))
+                Assert.True(Ends(client.Client))
+            End Using
         Next
         Dim cancelled = IO.Path.GetTempFileName()
         OnUi(Sub() sender.OFD1.FileName = cancelled)

@@ -63,7 +63,8 @@ Public Class FileTransferSend
         Else
             m_isError = True
         End If
-
+        s.Close()
+        m_listener.Close()
 
         If m_isError Then
             RaiseEvent TransferFailed(Me, m_file)
