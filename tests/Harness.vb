@@ -65,13 +65,13 @@ Module Harness
         Return OnUi(Function() Receiver.lblIPAddress.Text).Split(" "c).Last()
     End Function
 
-    ' The sender's settings file, in the working folder, with the receiver's address first.
-    Sub WriteSettings()
-        File.WriteAllLines("C:\Sent\RobotSettings.txt", {ReceiverAddress(), "only the first line is read"})
+    ' The sender's settings file, in the working folder, with the receiver's address (or another) first.
+    Sub WriteSettings(Optional address As String = Nothing)
+        File.WriteAllLines("C:\Sent\RobotSettings.txt", {If(address, ReceiverAddress()), "only the first line is read"})
     End Sub
 
-    Function NewSender() As frmMain
-        WriteSettings()
+    Function NewSender(Optional address As String = Nothing) As frmMain
+        WriteSettings(address)
         Return OnUi(Function() Shown(New frmMain()))
     End Function
 
@@ -98,7 +98,7 @@ Module Harness
         WaitFor(AddressOf Waiting)
     End Sub
 
-    Private Function Member(form As Object, name As String) As Object
+    Function Member(form As Object, name As String) As Object
         Return form.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form)
     End Function
 

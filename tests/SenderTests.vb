@@ -13,6 +13,18 @@ Public Class SenderTests
         Connect(sender)
         HangUp()
         Assert.Equal({"Got I/O streams", "Connection Successful"}, Lines(sender.lstData))
+        ' A controller that closes its end without TERM: the sender stops reading and closes too.
+        Dim controller As New Net.Sockets.TcpListener(Net.IPAddress.Parse("127.0.0.2"), 50000)
+        controller.Start()
+        Dim other = NewSender("127.0.0.2")
+        OnUi(Sub() other.btnConnect.PerformClick())
+        Using s = controller.AcceptSocket()
+            ' Should it never stop reading, its thread must not hold the test run open.
+            CType(Member(other, "readThread"), Threading.Thread).IsBackground = True
+            controller.Stop()
+            s.Shutdown(Net.Sockets.SocketShutdown.Send)
+            Assert.True(Ends(s))
+        End Using
     End Sub
 
     ' Jobs 3 and 9: the Send button and Enter; before Connect nothing goes, and nothing fails.

@@ -124,8 +124,8 @@ Public Class frmMain
             reader = New BinaryReader(output)
             DisplayMessage("MSG#Got I/O streams")
             DisableInput(False)
-            ' Only the exact message "TERM" ends this loop; a failed read is ignored and the loop
-            ' reads again.
+            ' The exact message "TERM" ends this loop, and so does a failed read, as when the
+            ' controller closes the connection.
             Do
                 Try
                     ' ReadString expects the length-prefixed strings that
@@ -134,7 +134,7 @@ Public Class frmMain
                     message = reader.ReadString()
                     DisplayMessage(message)
                 Catch ex As Exception
-
+                    Exit Do
                 End Try
             Loop Until (message = "TERM")
             writer.Close()
