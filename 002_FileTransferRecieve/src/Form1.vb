@@ -288,6 +288,7 @@ Public Class FileTransferReceive
             failure = True
         Finally
             If fs IsNot Nothing Then fs.Close()
+            m_client.Close()
         End Try
 
         If failure Then
