@@ -104,7 +104,7 @@ Public Class frmMain
                 send_to_robot(txtInput.Text, "MSG#")
                 Me.txtInput.Clear()
             End If
-        Catch ex As SocketException
+        Catch ex As IOException
             lstData.Items.Add("Error writing object")
 
 

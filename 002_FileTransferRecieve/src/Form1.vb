@@ -100,7 +100,7 @@ Public Class Form1
                 send_to_console(txtInput.Text, "message")
                 txtInput.Clear()
             End If
-        Catch ex As Net.Sockets.SocketException
+        Catch ex As IOException
             lstData.Items.Add("Error writing object")
         End Try
     End Sub
