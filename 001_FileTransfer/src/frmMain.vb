@@ -193,8 +193,8 @@ Public Class frmMain
         Dim strTempAddress As String = _
              System.Net.Dns.GetHostByName(strTempname).AddressList(0).ToString()
 
-        ' Files larger than Integer.MaxValue bytes overflow CInt and throw here.
-        prgStatus.Maximum = CInt(GetFileSize(path))
+        ' The bar holds an Integer, so files larger than Integer.MaxValue bytes fill it at that size.
+        prgStatus.Maximum = CInt(Math.Min(GetFileSize(path), Integer.MaxValue))
         send_to_robot(strTempAddress & "," & ftsend.GetPortNumber & "," & name & "," & GetFileSize(path), "FLE#")
 
     End Sub
@@ -223,7 +223,7 @@ Public Class frmMain
     Private Sub TransferProgressChangedHandler(ByVal sender As FileTransferSend, ByVal current As Long, ByVal maximum As Long)
         ' DisplayMessage re-posts to the UI thread, so this works whichever thread raises the
         ' event.
-        DisplayMessage("PRG#" & current)
+        DisplayMessage("PRG#" & Math.Min(current, Integer.MaxValue))
     End Sub
 
 End Class
