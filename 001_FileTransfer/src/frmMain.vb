@@ -113,8 +113,8 @@ Public Class frmMain
 
     Public Sub RunClient()
 
+        Dim client As New TcpClient
         Try
-            Dim client As New TcpClient
 
             client.Connect(IP_ADDRESS, 50000)
 
@@ -143,6 +143,7 @@ Public Class frmMain
             client.Close()
 
         Catch ex As Exception
+            client.Close()
             MessageBox.Show(ex.ToString, "Connection Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         End Try
