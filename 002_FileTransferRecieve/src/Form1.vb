@@ -106,29 +106,29 @@ Public Class Form1
     End Sub
 
     Private Function Start_File_Transfer(ByVal message As String) As Integer
-        Dim read_file As String
         Dim read_ip_address As String
-        Dim read_protocol As String
+        Dim read_port As String
+        Dim read_file As String
         Dim read_file_length As String
 
-        Dim command_starting_location As Integer = InStr(message, ",")
-        Dim command_ending_location As Integer = InStr(command_starting_location + 1, message, ",")
-        Dim command_middle_location As Integer = InStr(command_ending_location + 1, message, ",")
+        Dim first_comma_location As Integer = InStr(message, ",")
+        Dim second_comma_location As Integer = InStr(first_comma_location + 1, message, ",")
+        Dim third_comma_location As Integer = InStr(second_comma_location + 1, message, ",")
 
 
-        read_file = Mid(message, 1, command_starting_location - 1)
+        read_ip_address = Mid(message, 1, first_comma_location - 1)
 
         Dim FromIPAddress As IPAddress
 
-        read_ip_address = Mid(message, command_starting_location + 1, command_ending_location - command_starting_location - 1)
-        read_protocol = Mid(message, command_ending_location + 1, command_middle_location - command_ending_location - 1)
+        read_port = Mid(message, first_comma_location + 1, second_comma_location - first_comma_location - 1)
+        read_file = Mid(message, second_comma_location + 1, third_comma_location - second_comma_location - 1)
 
-        read_file_length = Mid(message, command_middle_location + 1)
+        read_file_length = Mid(message, third_comma_location + 1)
 
         FromIPAddress = CType(connection.RemoteEndPoint(), IPEndPoint).Address
 
 
-        Dim ftr As New FileTransferReceive(FromIPAddress, CInt(read_ip_address), read_protocol, CLng(read_file_length))
+        Dim ftr As New FileTransferReceive(FromIPAddress, CInt(read_port), read_file, CLng(read_file_length))
 
     End Function
 
