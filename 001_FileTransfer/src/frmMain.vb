@@ -43,7 +43,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub FrmChatClient_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmMain_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         connected = False
         ' readThread is a foreground thread blocked in ReadString, so closing the form alone would
         ' leave the process running; Environment.Exit ends it.

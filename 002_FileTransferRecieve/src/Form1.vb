@@ -16,7 +16,7 @@ Public Class Form1
     Private connected As Boolean
     Dim FromIPAddress As IPAddress
 
-    Private Sub FrmChatServer_Load(ByVal sender As System.Object, _
+    Private Sub Form1_Load(ByVal sender As System.Object, _
             ByVal e As System.EventArgs) Handles MyBase.Load
 
         connected = True
@@ -38,7 +38,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub FrmChatServer_FormClosing(ByVal sender As Object, _
+    Private Sub Form1_FormClosing(ByVal sender As Object, _
             ByVal e As System.Windows.Forms.FormClosingEventArgs) _
             Handles Me.FormClosing
         Environment.Exit(Environment.ExitCode)
