@@ -50,7 +50,6 @@ Public Class frmMain
         Environment.Exit(Environment.ExitCode)
     End Sub
     Private Sub DisplayMessage(ByVal message As String)
-        Dim displayText As Object = ""
         If lstData.InvokeRequired = True Then
             ' RunClient calls this from readThread, so the call is re-posted to the UI thread
             ' before any control is touched.
@@ -64,20 +63,17 @@ Public Class frmMain
             message = Mid$(message, 5, message.Length - 4)
             Select Case command
                 Case "MSG#"
-                    displayText = message
-                    lstData.Items.Add(displayText)
+                    lstData.Items.Add(message)
                 Case "MSGB"
                     MsgBox(message, MsgBoxStyle.Critical, "Message")
-                    displayText = message
-                    lstData.Items.Add(displayText)
+                    lstData.Items.Add(message)
                     ' Selecting then deselecting the newest item scrolls it into view without
                     ' leaving it highlighted.
                     lstData.SetSelected(lstData.Items.Count - 1, True)
                     lstData.SetSelected(lstData.Items.Count - 1, False)
                 Case "CON#"
-                    displayText = "Connection Successful"
                     connecting = True
-                    lstData.Items.Add(displayText)
+                    lstData.Items.Add("Connection Successful")
                     lstData.SetSelected(lstData.Items.Count - 1, True)
                     lstData.SetSelected(lstData.Items.Count - 1, False)
                 Case "PRG#"

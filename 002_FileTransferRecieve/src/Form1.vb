@@ -51,7 +51,6 @@ Public Class Form1
     Private Sub DisplayMessage(ByVal message As String)
 
         ' If thread changing comes in, delat with it
-        Dim arg As Object = ""
         Dim msg_type As String
         If Me.lstData.InvokeRequired Then
             Me.Invoke(New DisplayDelegate(AddressOf DisplayMessage), New Object() {message})
@@ -60,8 +59,7 @@ Public Class Form1
             message = Mid(message, 5, message.Length - 4)
             Select Case msg_type
                 Case "MSG#"
-                    arg = message
-                    lstData.Items.Add(arg)
+                    lstData.Items.Add(message)
                     lstData.SetSelected(lstData.Items.Count() - 1, True)
                     lstData.SetSelected(lstData.Items.Count() - 1, False)
 
