@@ -35,9 +35,9 @@ Public Class FileTransferSend
     Private Sub doListen()
         Dim readBytes As Integer = 0
         Dim s As Socket
-        Dim m_data(BUFFER_SIZE - 1) As Byte
-        Dim m_bytesSent As Long = 0
-        Dim m_isError As Boolean = False
+        Dim data(BUFFER_SIZE - 1) As Byte
+        Dim bytesSent As Long = 0
+        Dim isError As Boolean = False
         Dim fs As FileStream = Nothing
 
         s = m_listener.Accept()
@@ -46,27 +46,27 @@ Public Class FileTransferSend
                 fs = New FileStream(m_file, FileMode.Open, FileAccess.Read, FileShare.Read)
 
                 Do
-                    readBytes = fs.Read(m_data, 0, BUFFER_SIZE)
+                    readBytes = fs.Read(data, 0, BUFFER_SIZE)
                     If readBytes > 0 Then
-                        s.Send(m_data, readBytes, SocketFlags.None)
-                        m_bytesSent += readBytes
-                        RaiseEvent TransferProgressChanged(Me, m_bytesSent, fs.Length)
+                        s.Send(data, readBytes, SocketFlags.None)
+                        bytesSent += readBytes
+                        RaiseEvent TransferProgressChanged(Me, bytesSent, fs.Length)
                     End If
                 Loop While readBytes > 0
             Catch
-                m_isError = True
+                isError = True
             Finally
                 If Not fs Is Nothing Then
                     fs.Close()
                 End If
             End Try
         Else
-            m_isError = True
+            isError = True
         End If
         s.Close()
         m_listener.Close()
 
-        If m_isError Then
+        If isError Then
             RaiseEvent TransferFailed(Me, m_file)
         Else
             RaiseEvent TransferFinished(Me, m_file)
